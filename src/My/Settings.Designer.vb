@@ -43,6 +43,24 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("Server=127.0.0.1;Port=3307;Database=samm;User ID=samm;Password=samm")>  _
+        Public ReadOnly Property cadenaConexion() As String
+            Get
+                Return CType(Me("cadenaConexion"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("01")>  _
+        Public ReadOnly Property eid() As String
+            Get
+                Return CType(Me("eid"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 

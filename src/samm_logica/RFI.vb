@@ -286,7 +286,7 @@ Public Class RFI
                         ' lands on the column named after that day because "sucursal" stays at
                         ' ordinal 0 and the day columns "1" to "31" follow in order.
                         t_obj_fila1(CDate(t_obj_fila("fecha_ff")).Day) += 1
-                        t_obj_fila1("mes") = CDate(t_obj_fila("fecha_ff")).Month
+                        t_obj_fila1("mes") = CDate(t_obj_fila("fecha_ff")).Month & "-" & CDate(t_obj_fila("fecha_ff")).Year
                         ' Any nonzero value marks that this sucursal already has a row.
                         t_int = 5
                     End If
@@ -340,7 +340,7 @@ Public Class RFI
                         ' The integer Day is a column ordinal. It matches the day-named column
                         ' only while "equipo" stays first.
                         t_obj_fila1(CDate(t_obj_fila("fecha_ff")).Day) += 1
-                        t_obj_fila1("mes") = CDate(t_obj_fila("fecha_ff")).Month
+                        t_obj_fila1("mes") = CDate(t_obj_fila("fecha_ff")).Month & "-" & CDate(t_obj_fila("fecha_ff")).Year
                         t_int = 5
                     End If
 
@@ -1139,8 +1139,8 @@ Public Class RFI
         Dim t_dtt_retorno As datatable = Nothing
         Dim t_int_tipoPlantilla = f_int_tipoPlantilla(p_int_idReporte, p_eid)
         Dim t_bol_calculaTOP As Boolean
-        ' Template type 0 returns an empty table. Any type other than 1 or 2 leaves the result
-        ' Nothing, and f_dtt_establecerEJEY passes Nothing through.
+        ' Template type 0 returns an empty table. Type 3 takes the branch of type 1. Any other type
+        ' leaves the result Nothing, and f_dtt_establecerEJEY passes Nothing through.
         If t_int_tipoPlantilla = 0 Then
             Return New DataTable
         End If
@@ -1152,7 +1152,7 @@ Public Class RFI
 
         Dim t_dbl_valorTotal As Double = 0
 
-        If t_int_tipoPlantilla = 1 Then
+        If t_int_tipoPlantilla = 1 Or t_int_tipoPlantilla = 3 Then
             If t_bol_calculaTOP Then
                 t_dtt_serieX = f_dtt_validarEtiqueta(t_dtt_serieX)
                 t_dtt_retorno = f_dtt_efectuarTOP(t_dtt_serieX, t_dtt_resultadoTiempo, p_int_top, False)
@@ -1164,7 +1164,7 @@ Public Class RFI
 
             ' The grand total is placed on the first row only.
             If t_dtt_retorno.Rows.Count > 0 And t_dtt_resultadoTotal.Rows.Count > 0 Then
-                t_dtt_retorno.Columns.Add("total")
+                t_dtt_retorno.Columns.Add("total", GetType(Double))
                 t_dtt_retorno.Rows(0)("total") = t_dtt_resultadoTotal.Rows(0)("total")
             End If
         ElseIf t_int_tipoPlantilla = 2 Then
@@ -1350,7 +1350,7 @@ Public Class RFI
                     t_dtr_fila("valores") = Math.Round(CDbl(t_dtr_fila("valores")), t_int_decimales)
                 End If
             End If
-            If t_dtr_fila("total").ToString <> DBNull.Value.ToString Then
+            If p_dtt.Columns.Contains("total") AndAlso t_dtr_fila("total").ToString <> DBNull.Value.ToString Then
                 If Double.TryParse(t_dtr_fila("total"), t_dtr_fila("total")) Then
                     t_dtr_fila("total") = Math.Round(CDbl(t_dtr_fila("total")), t_int_decimales)
                 End If

@@ -259,7 +259,7 @@ Namespace samm_web
                             ' to f_dtt_obtenerDataSource.
                             If CBool(Global.samm_logica.Miscelanea.f_bol_esDBNULL(drwOrigen.Item("origenDato_codigo").GetType())) Then
                                 Dim rfi_lectura As New samm_logica.RFI(Me.a_int_idReporte, -1)
-                                dtt_resultado = rfi_lectura.f_dtt_obtenerDataSource(drwOrigen.Item("origendato"), , dtt_resultado)
+                                dtt_resultado = rfi_lectura.f_dtt_obtenerDataSource(drwOrigen.Item("origendato"), "", dtt_resultado)
                             Else
                                 Dim rfi_lectura As New samm_logica.RFI(Me.a_int_idReporte, -1)
                                 dtt_resultado = rfi_lectura.f_dtt_obtenerDataSource(drwOrigen.Item("origendato"), drwOrigen.Item("origenDato_codigo"), dtt_resultado)
