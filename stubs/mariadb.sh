@@ -17,7 +17,7 @@ fi
 if ! mariadb-admin --socket="$socket" -uroot ping >/dev/null 2>&1; then
   if [ ! -d "$datos/mysql" ]; then
     mkdir -p "$datos"
-    mariadb-install-db --user=root --datadir="$datos" --auth-root-authentication-method=socket >/dev/null
+    mariadb-install-db --user=root --datadir="$datos" --auth-root-authentication-method=socket >"$datos/install.log" 2>&1
   fi
   mariadbd --user=root --datadir="$datos" --socket="$socket" --pid-file="$datos/mariadb.pid" \
     --bind-address=127.0.0.1 --port=$puerto --sql-mode=MSSQL --skip-log-bin \
