@@ -102,6 +102,7 @@ Public Class InfoReporteLocalPruebas
     <Fact>
     Public Sub NombreDeExportacionDelDocumentoODelTitulo()
         Assert.Equal("COT-15", f_obj_info(3, 31, "5", 32, "7").a_str_nombreReporte)
+        Assert.Equal("COT-15", f_obj_info(3, 32, "7", 34, "15/01/2027").a_str_nombreReporte)
         Assert.Equal("Listado_de_ventas", f_obj_info(1, 11, "7").a_str_nombreReporte)
     End Sub
 

@@ -57,6 +57,7 @@ Public Class RFIPruebas
             205, 0, 0, 0, 0, "Equipo extra", 0, 0, 0,
             206, 205, 0, 0, 0, "Grupo", 0, 0, 0,
             207, 206, 104, 5, 1, "Aceite", 4, 200, 38,
+            208, 206, 101, 5, 1, "Sello", 1, 100, 19,
             209, 0, 104, 5, 1, "Aceite", 1, 10, 1.9)
         For Each t_strV In ("id_documento|20;num|;detalle|'';catalogo_codigo|'';totalPlaneado|subtotalPlaneado + ivaPlaneado;" &
                 "valorUnitarioPlaneado|0;cantidadEjecutado|cantidadPlaneado;subtotalEjecutado|subtotalPlaneado;" &
@@ -66,10 +67,11 @@ Public Class RFIPruebas
         t_dtt = f_dtt_origen("f_dtt_adecuarItemsCotizacionLanvemex", t_dtt)
         Assert.Equal({"     Kit bomba", "         Linea kit", "          Sello", "     Equipo extra", "     Motor", "     Aceite"}, f_strV_columna(t_dtt, "itemDocumento"))
         Assert.Equal({"KITS", "KITS", "KITS", "EQUIPOS ADICIONAL", "MOTORES", "REPUESTOS"}, f_strV_columna(t_dtt, "id_subtipocatalogo"))
-        Assert.Equal({"112,5", "-5", "-5", "225", "0", "11,25"}, f_strV_columna(t_dtt, "subtotalPlaneado"))
-        Assert.Equal({"2", "2", "2", "4", "3", "1"}, f_strV_columna(t_dtt, "cantidadPlaneado"))
+        Assert.Equal({"112,5", "-5", "-5", "337,5", "0", "11,25"}, f_strV_columna(t_dtt, "subtotalPlaneado"))
+        Assert.Equal({"2", "2", "2", "5", "3", "1"}, f_strV_columna(t_dtt, "cantidadPlaneado"))
+        Assert.Equal({"56,25", "-5", "-5", "67,5", "0", "11,25"}, f_strV_columna(t_dtt, "valorUnitarioPlaneado"))
         Assert.Equal({"3", "0", "8", "0", "3", "0"}, f_strV_columna(t_dtt, "puntos"))
-        Assert.Equal({"K-100", "50"}, {t_dtt.Rows(0)("catalogo_codigo").ToString, t_dtt.Rows(0)("valorUnitarioEjecutado").ToString})
+        Assert.Equal({"K-100", "50", "60"}, {t_dtt.Rows(0)("catalogo_codigo").ToString, t_dtt.Rows(0)("valorUnitarioEjecutado").ToString, t_dtt.Rows(3)("valorUnitarioEjecutado").ToString})
     End Sub
 
     <Fact>

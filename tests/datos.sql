@@ -5,7 +5,7 @@ INSERT INTO rep_reporte VALUES (1, 'Listado de ventas', 'ventas', 0), (2, 'Lista
   (9, 'Columnas', 'p_ind_columnas', 0), (10, 'Reporte de O''Brien', 'o''brien', 0);
 INSERT INTO rep_campoReporte VALUES (11, 1, 'id_documento', 'doc_documento', 0),
   (21, 2, 'id_documento', 'doc_documento', 0), (31, 3, 'id', 'doc_documento', 0),
-  (32, 3, 'id_documento', 'doc_documento', 0), (33, 3, 'id', 'doc_documento', 1),
+  (32, 3, 'id_documento', 'doc_documento', 0), (33, 3, 'id', 'doc_documento', 1), (34, 3, 'fecha', '', 0),
   (41, 4, 'id_documento', 'doc_documento', 0), (51, 5, 'anio', '', 0);
 INSERT INTO rep_opcionReporte VALUES (1, 1, 'x', 'A', 1), (2, 1, 'y', 'B', 1), (3, 1, 'z', 'C', 0);
 INSERT INTO rep_origenDato VALUES (1, 1, 'p_items', NULL, 30), (2, 1, 'p_items_id', 's_dividirOrigenDato(2)', 30),

@@ -5,11 +5,13 @@ Namespace Global.capadatos.samm_datos
     ''' </summary>
     Public Class rep_campoReporte
         Private m_str_valor As String = ""
+        Public ReadOnly Property a_int_id As Integer
         Public ReadOnly Property a_str_campoReporte As String = ""
         Public ReadOnly Property a_bol_parametroTotal As Boolean
         Public Sub New(ByVal p_int_id As Integer, ByVal p_int_idUsuario As Integer)
             Dim t_dtr As DataRow = tablas.f_dtr_fila("rep_campoReporte", p_int_id)
             If t_dtr IsNot Nothing Then
+                a_int_id = t_dtr("id")
                 a_str_campoReporte = t_dtr("campoReporte")
                 a_bol_parametroTotal = t_dtr("parametroTotal")
             End If

@@ -948,12 +948,12 @@ Public Class RFI
                         t_dtt.Rows(t_int_cantidadFilasAntes)("cantidadPlaneado") += t_dtr_filasKits2("cantidadPlaneado")
                         t_dtt.Rows(t_int_cantidadFilasAntes)("ivaPlaneado") += t_dtr_filasKits2("ivaPlaneado") * t_dbl_porcentaje
                         t_dtt.Rows(t_int_cantidadFilasAntes)("subtotalPlaneado") += t_dtr_filasKits2("subtotalPlaneado") * t_dbl_porcentaje
-                        t_dtt.Rows(t_int_cantidadFilasAntes)("valorUnitarioPlaneado") += t_dtt.Rows(t_int_cantidadFilasAntes)("subtotalPlaneado") / IIf(t_dtr_filasKits2("cantidadPlaneado") = 0, 1, t_dtr_filasKits2("cantidadPlaneado"))
+                        t_dtt.Rows(t_int_cantidadFilasAntes)("valorUnitarioPlaneado") = t_dtt.Rows(t_int_cantidadFilasAntes)("subtotalPlaneado") / IIf(t_dtt.Rows(t_int_cantidadFilasAntes)("cantidadPlaneado") = 0, 1, t_dtt.Rows(t_int_cantidadFilasAntes)("cantidadPlaneado"))
                         t_dtt.Rows(t_int_cantidadFilasAntes)("totalPlaneado") += t_dtr_filasKits2("totalPlaneado") * t_dbl_porcentaje
                         t_dtt.Rows(t_int_cantidadFilasAntes)("cantidadEjecutado") += t_dtr_filasKits2("cantidadEjecutado")
                         t_dtt.Rows(t_int_cantidadFilasAntes)("ivaEjecutado") += t_dtr_filasKits2("ivaEjecutado")
                         t_dtt.Rows(t_int_cantidadFilasAntes)("subtotalEjecutado") += t_dtr_filasKits2("subtotalEjecutado")
-                        t_dtt.Rows(t_int_cantidadFilasAntes)("valorUnitarioEjecutado") += t_dtt.Rows(t_int_cantidadFilasAntes)("subtotalEjecutado") / IIf(t_dtr_filasKits2("cantidadEjecutado") = 0, 1, t_dtr_filasKits2("cantidadEjecutado"))
+                        t_dtt.Rows(t_int_cantidadFilasAntes)("valorUnitarioEjecutado") = t_dtt.Rows(t_int_cantidadFilasAntes)("subtotalEjecutado") / IIf(t_dtt.Rows(t_int_cantidadFilasAntes)("cantidadEjecutado") = 0, 1, t_dtt.Rows(t_int_cantidadFilasAntes)("cantidadEjecutado"))
                         t_dtt.Rows(t_int_cantidadFilasAntes)("totalEjecutado") += t_dtr_filasKits2("totalEjecutado")
 
                     ElseIf t_dtr_filasKits2("id_tipocatalogo") = enu_tipoCatalogo.EQUIPO Then
@@ -1024,7 +1024,7 @@ Public Class RFI
                     t_dtr_filaNueva("cantidadPlaneado") += t_dtr_dataGrid("cantidadPlaneado")
                     t_dtr_filaNueva("ivaPlaneado") += t_dtr_dataGrid("ivaPlaneado") * t_dbl_porcentaje
                     t_dtr_filaNueva("subtotalPlaneado") += t_dtr_dataGrid("subtotalPlaneado") * t_dbl_porcentaje
-                    t_dtr_filaNueva("valorUnitarioPlaneado") = t_dtr_filaNueva("subtotalPlaneado") * t_dbl_porcentaje / IIf(t_dtr_filaNueva("cantidadPlaneado") = 0, 1, t_dtr_filaNueva("cantidadPlaneado"))
+                    t_dtr_filaNueva("valorUnitarioPlaneado") = t_dtr_filaNueva("subtotalPlaneado") / IIf(t_dtr_filaNueva("cantidadPlaneado") = 0, 1, t_dtr_filaNueva("cantidadPlaneado"))
                     t_dtr_filaNueva("totalPlaneado") = t_dtr_filaNueva("subtotalPlaneado") + t_dtr_filaNueva("ivaPlaneado")
 
                     t_dtr_filaNueva("cantidadEjecutado") += t_dtr_dataGrid("cantidadEjecutado")

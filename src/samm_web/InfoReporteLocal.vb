@@ -103,11 +103,12 @@ Namespace samm_web
                     'buscar si los facultan en sus filtros
                     dttfiltro_formato = samm_datos.rep_campoReporte.f_dttrep_campoReportes("id_reporte=" & m_obj_repReporte.a_int_id & " and tabla like 'doc_%' " + _
                                                                                               " and camporeporte like 'id%' ", , "id", "")
-                    ' Every filter is looked up and each one overwrites the name, so the last
-                    ' filter with a result wins. Within one result, the last row's nombrePDF is
-                    ' used. Each filter value must convert to an Integer.
+                    ' Each of these document id filters is looked up and overwrites the name, so
+                    ' the last one decides, and one without a result leaves it empty. Within one
+                    ' result, the last row's nombrePDF is used.
                     If dttfiltro_formato.Rows.Count > 0 Then
                         For Each campoReporte As samm_datos.rep_campoReporte In m_objV_filtros
+                            If dttfiltro_formato.Select("id=" & campoReporte.a_int_id).Length = 0 Then Continue For
                             int_id = campoReporte.getA_str_valor
                             Dim dtt_comando As DataTable
                             dtt_comando = samm_datos.tablas.f_dtt_ejecutarcomando("exec _nombreArchivoExportar " & int_id & "")
