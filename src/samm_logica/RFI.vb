@@ -389,14 +389,9 @@ Public Class RFI
             Case "f_dtt_movimientoEquipo"
                 Return Equipo.f_dtt_movimientoEquipo(p_dtt)
             Case "s_dividirOrigenDato(3)"
-                Dim t_dtt_t1 As DataTable
-                t_dtt_t1 = s_dividirOrigenDato(p_dtt, 3)
-                Return t_dtt_t1
+                Return s_dividirOrigenDato(p_dtt, 3)
             Case "s_dividirOrigenDato(2)"
-                Dim t_dtt_t2 As DataTable
-                t_dtt_t2 = s_dividirOrigenDato(p_dtt, 2)
-
-                Return t_dtt_t2
+                Return s_dividirOrigenDato(p_dtt, 2)
 
             Case "f_dtt_crearTablaProgramacionAnual"
                 Return f_dtt_crearTablaProgramacionAnual(p_dtt)
@@ -563,17 +558,11 @@ Public Class RFI
     Public Shared Function f_dtt_obtenerSubDataSource(ByVal p_dtt As DataTable) As DataTable
         Select Case p_dtt.TableName
             Case "rep_variablesMedicionXOT"
-                Dim t_dtt_t1 As DataTable
-                t_dtt_t1 = s_dividirOrigenDato(p_dtt, 3)
-                Return t_dtt_t1
+                Return s_dividirOrigenDato(p_dtt, 3)
             Case "rep_especificacionesTecnicasXOT"
-                Dim t_dtt_t2 As DataTable
-                t_dtt_t2 = s_dividirOrigenDato(p_dtt, 3)
-                Return t_dtt_t2
+                Return s_dividirOrigenDato(p_dtt, 3)
             Case "rep_checkListXOT"
-                Dim t_dtt_t3 As DataTable
-                t_dtt_t3 = s_dividirOrigenDato(p_dtt, 2)
-                Return t_dtt_t3
+                Return s_dividirOrigenDato(p_dtt, 2)
             Case "rep_programacionSemanal"
                 Return programacionSemanal(p_dtt)
             Case Else
@@ -736,7 +725,6 @@ Public Class RFI
         Dim t_dbl_porcentaje As Double
 
         t_dtv_dataGrid.RowFilter = "id_subtipoCatalogo=" & t_int & " and id_itemDocumento_superior=0 and id_catalogo=0"
-        t_dtt_dataGridTemporal = New DataTable
         t_dtt_dataGridTemporal = t_dtv_dataGrid.ToTable.Copy
         t_dtv_detalleTempario = New DataView(cat_detalleTempario.f_dttcat_detalleTemparios("", "", "id,id_catalogo,cat_catalogo_tempario_id_subtipocatalogo,[id_catalogo.tempario],cantidadEstandar,cat_catalogo_id_subtipoCatalogo", "01"), "", "", DataViewRowState.CurrentRows)
         t_dtt_subtipoCatalogo = cat_subtipoCatalogo.f_dttcat_subtipoCatalogos("id_tipoCatalogo=" & enu_tipoCatalogo.EQUIPO, "", "id", "01")

@@ -130,9 +130,9 @@ Namespace samm_web
                 ' Without a file name, the report title is used with spaces turned into
                 ' underscores, for example "Orden de compra" becomes "Orden_de_compra".
                 If str_nombreReporte = "" Then
-                    Return m_obj_repReporte.a_str_reporte.Replace(" ", "_") + str_nombreReporte
+                    Return m_obj_repReporte.a_str_reporte.Replace(" ", "_")
                 Else
-                    Return String.Concat(str_nombreReporte)
+                    Return str_nombreReporte
                 End If
             End Get
         End Property
@@ -258,7 +258,7 @@ Namespace samm_web
                         If str_resultadoEjecucion = "" Then
                             ' The two branches differ only in whether origenDato_codigo is passed
                             ' to f_dtt_obtenerDataSource.
-                            If CBool(Global.samm_logica.Miscelanea.f_bol_esDBNULL(drwOrigen.Item("origenDato_codigo").GetType())) Then
+                            If Global.samm_logica.Miscelanea.f_bol_esDBNULL(drwOrigen.Item("origenDato_codigo").GetType()) Then
                                 Dim rfi_lectura As New samm_logica.RFI(Me.a_int_idReporte, -1)
                                 dtt_resultado = rfi_lectura.f_dtt_obtenerDataSource(drwOrigen.Item("origendato"), "", dtt_resultado)
                             Else
