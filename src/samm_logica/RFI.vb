@@ -254,10 +254,10 @@ Public Class RFI
         Return p_dtt
     End Function
     ''' <summary>
-    ''' This counts source rows per sucursal and per day of month p_int. The day columns default to
+    ''' This counts source rows per sucursal and per day of month p_int_mes. The day columns default to
     ''' 0 so that += works on new rows.
     ''' </summary>
-    Public Function f_dtt_crearTablaProgramacionAnualSucursal(ByVal p_dtt As DataTable, ByVal p_int As Integer)
+    Public Function f_dtt_crearTablaProgramacionAnualSucursal(ByVal p_dtt As DataTable, ByVal p_int_mes As Integer)
         Dim t_dtt As DataTable = New DataTable
         Dim t_dtr_resultado As DataRow
         Dim t_dtc As DataColumn
@@ -278,8 +278,8 @@ Public Class RFI
         For Each t_obj_fila As DataRow In p_dtt.Rows
             ' Only the month is compared, so rows from the same month of different years are
             ' counted together.
-            If CDate(t_obj_fila("fecha_ff")).Month = p_int Then
-                Dim t_int As Integer = 0
+            If CDate(t_obj_fila("fecha_ff")).Month = p_int_mes Then
+                Dim t_int_filaExistente As Integer = 0
                 For Each t_obj_fila1 As DataRow In t_dtt.Rows
                     If t_obj_fila1("sucursal") = t_obj_fila("sucursal") Then
                         ' The integer Day indexes the column by ordinal, not by name. This only
@@ -288,11 +288,11 @@ Public Class RFI
                         t_obj_fila1(CDate(t_obj_fila("fecha_ff")).Day) += 1
                         t_obj_fila1("mes") = CDate(t_obj_fila("fecha_ff")).Month & "-" & CDate(t_obj_fila("fecha_ff")).Year
                         ' Any nonzero value marks that this sucursal already has a row.
-                        t_int = 5
+                        t_int_filaExistente = 5
                     End If
 
                 Next
-                If t_int = 0 Then
+                If t_int_filaExistente = 0 Then
                     t_dtr_resultado = t_dtt.NewRow
                     t_dtr_resultado("sucursal") = t_obj_fila("sucursal")
                     t_dtr_resultado(CDate(t_obj_fila("fecha_ff")).Day) += 1
@@ -314,7 +314,7 @@ Public Class RFI
     ''' <summary>
     ''' This is the same counting as f_dtt_crearTablaProgramacionAnualSucursal, keyed by equipo.
     ''' </summary>
-    Public Function f_dtt_crearTablaProgramacionAnualEquipo(ByVal p_dtt As DataTable, ByVal p_int As Integer)
+    Public Function f_dtt_crearTablaProgramacionAnualEquipo(ByVal p_dtt As DataTable, ByVal p_int_mes As Integer)
         Dim t_dtt As DataTable = New DataTable
         Dim t_dtr_resultado As DataRow
         Dim t_dtc As DataColumn
@@ -333,19 +333,19 @@ Public Class RFI
         t_dtt.Columns.Add("mes")
 
         For Each t_obj_fila As DataRow In p_dtt.Rows
-            If CDate(t_obj_fila("fecha_ff")).Month = p_int Then
-                Dim t_int As Integer = 0
+            If CDate(t_obj_fila("fecha_ff")).Month = p_int_mes Then
+                Dim t_int_filaExistente As Integer = 0
                 For Each t_obj_fila1 As DataRow In t_dtt.Rows
                     If t_obj_fila1("equipo") = t_obj_fila("equipo") Then
                         ' The integer Day is a column ordinal. It matches the day-named column
                         ' only while "equipo" stays first.
                         t_obj_fila1(CDate(t_obj_fila("fecha_ff")).Day) += 1
                         t_obj_fila1("mes") = CDate(t_obj_fila("fecha_ff")).Month & "-" & CDate(t_obj_fila("fecha_ff")).Year
-                        t_int = 5
+                        t_int_filaExistente = 5
                     End If
 
                 Next
-                If t_int = 0 Then
+                If t_int_filaExistente = 0 Then
                     t_dtr_resultado = t_dtt.NewRow
                     t_dtr_resultado("equipo") = t_obj_fila("equipo")
                     t_dtr_resultado(CDate(t_obj_fila("fecha_ff")).Day) += 1
@@ -367,13 +367,13 @@ Public Class RFI
     ''' <summary>
     ''' This accepts either "M" or "M-YYYY". Without a year it uses the current year.
     ''' </summary>
-    Private Function f_str_pasarAMeses(ByVal p_int_mes As String) As String
-        Dim t_str As String = p_int_mes
+    Private Function f_str_pasarAMeses(ByVal p_str_mes As String) As String
+        Dim t_str As String = p_str_mes
         Dim t_dat As Date
         If t_str.Split("-").Length > 1 Then
-            t_dat = New Date(Integer.Parse(p_int_mes.Split("-")(1)), Integer.Parse(p_int_mes.Split("-")(0)), 1)
+            t_dat = New Date(Integer.Parse(p_str_mes.Split("-")(1)), Integer.Parse(p_str_mes.Split("-")(0)), 1)
         Else
-            t_dat = New Date(Today.Year, Integer.Parse(p_int_mes.Split("-")(0)), 1)
+            t_dat = New Date(Today.Year, Integer.Parse(p_str_mes.Split("-")(0)), 1)
         End If
         ' The month name comes from the current culture and is cut to its first three letters in
         ' upper case, followed by " - " and the year.
@@ -705,12 +705,12 @@ Public Class RFI
     ''' For each top-level kit item of this subtype, this writes a header row, then each kit line
     ''' with its parts beneath it. Indentation grows from 5 to 9 to 10 spaces.
     ''' </summary>
-    Private Sub s_ordenarKITs(ByRef t_dtt As DataTable, ByRef p_dtt As DataTable, ByRef t_intV_itemsInsertados As ArrayList, ByVal t_int As Integer, ByVal p_dbl_porcentaje As Double)
+    Private Sub s_ordenarKITs(ByRef t_dtt As DataTable, ByRef p_dtt As DataTable, ByRef t_intV_itemsInsertados As ArrayList, ByVal p_int_idSubtipoCatalogo As Integer, ByVal p_dbl_porcentaje As Double)
         '''''Empezar a adecuar la informacion a la nueva distribución
         ''''''KIT'S##############################################################################################################
 
         Dim t_dtv_dataGrid As New DataView(p_dtt)
-        Dim t_obj_subtipoCatalogo As New cat_subtipoCatalogo(t_int, -1)
+        Dim t_obj_subtipoCatalogo As New cat_subtipoCatalogo(p_int_idSubtipoCatalogo, -1)
         Dim t_dtr_filaNueva As DataRow
         Dim t_int_cantidadFilasAntes As Integer
         Dim t_dtv_detalleTempario As DataView
@@ -724,7 +724,7 @@ Public Class RFI
         Dim t_obj_itemCotizacion As doc_itemDocumento
         Dim t_dbl_porcentaje As Double
 
-        t_dtv_dataGrid.RowFilter = "id_subtipoCatalogo=" & t_int & " and id_itemDocumento_superior=0 and id_catalogo=0"
+        t_dtv_dataGrid.RowFilter = "id_subtipoCatalogo=" & p_int_idSubtipoCatalogo & " and id_itemDocumento_superior=0 and id_catalogo=0"
         t_dtt_dataGridTemporal = t_dtv_dataGrid.ToTable.Copy
         t_dtv_detalleTempario = New DataView(cat_detalleTempario.f_dttcat_detalleTemparios("", "", "id,id_catalogo,cat_catalogo_tempario_id_subtipocatalogo,[id_catalogo.tempario],cantidadEstandar,cat_catalogo_id_subtipoCatalogo", "01"), "", "", DataViewRowState.CurrentRows)
         t_dtt_subtipoCatalogo = cat_subtipoCatalogo.f_dttcat_subtipoCatalogos("id_tipoCatalogo=" & enu_tipoCatalogo.EQUIPO, "", "id", "01")
@@ -883,19 +883,19 @@ Public Class RFI
     ''' For each top-level item of this subtype, this writes one row that adds up its TEMPARIO
     ''' grandchildren.
     ''' </summary>
-    Private Sub s_ordenarEquiposAdicionales(ByRef t_dtt As DataTable, ByRef p_dtt As DataTable, ByRef t_intV_itemsInsertados As ArrayList, ByVal t_int As Integer, ByVal p_dbl_porcentaje As Double)
+    Private Sub s_ordenarEquiposAdicionales(ByRef t_dtt As DataTable, ByRef p_dtt As DataTable, ByRef t_intV_itemsInsertados As ArrayList, ByVal p_int_idSubtipoCatalogo As Integer, ByVal p_dbl_porcentaje As Double)
 
         '''''Empezar a adecuar la informacion a la nueva distribución
 
         Dim t_dtv_dataGrid As New DataView(p_dtt)
-        Dim t_obj_subtipoCatalogo As New cat_subtipoCatalogo(t_int, -1)
+        Dim t_obj_subtipoCatalogo As New cat_subtipoCatalogo(p_int_idSubtipoCatalogo, -1)
         Dim t_dtr_filaNueva As DataRow
         Dim t_int_cantidadFilasAntes As Integer
         Dim t_dtt_dataGridTemporal As DataTable
         Dim t_dbl_porcentaje As Double
         Dim t_dtt_StdKitExistente As DataTable
 
-        t_dtv_dataGrid.RowFilter = "id_subtipoCatalogo=" & t_int & " and id_itemDocumento_superior=0 and id_catalogo=0"
+        t_dtv_dataGrid.RowFilter = "id_subtipoCatalogo=" & p_int_idSubtipoCatalogo & " and id_itemDocumento_superior=0 and id_catalogo=0"
         t_dtt_dataGridTemporal = t_dtv_dataGrid.ToTable.Copy
 
         For Each t_dtr_filaTemp1 As DataRow In t_dtt_dataGridTemporal.Rows
@@ -954,8 +954,8 @@ Public Class RFI
         Next
 
     End Sub
-    Private Sub s_ordenarOtrosTiposCatalogo(ByRef t_dtt As DataTable, ByRef p_dtt As DataTable, ByRef t_intV_itemsInsertados As ArrayList, ByVal t_int As Integer, ByVal p_dbl_porcentaje As Double)
-        Dim t_obj_subtipoCatalogo As New cat_subtipoCatalogo(t_int, -1)  '' aca se recore el grid y se muestra las sumas de cada subtipo en la fila
+    Private Sub s_ordenarOtrosTiposCatalogo(ByRef t_dtt As DataTable, ByRef p_dtt As DataTable, ByRef t_intV_itemsInsertados As ArrayList, ByVal p_int_idSubtipoCatalogo As Integer, ByVal p_dbl_porcentaje As Double)
+        Dim t_obj_subtipoCatalogo As New cat_subtipoCatalogo(p_int_idSubtipoCatalogo, -1)  '' aca se recore el grid y se muestra las sumas de cada subtipo en la fila
         Dim t_obj_catalogo As cat_catalogo 'se presentan subtipos de servicio , materiales y repuestos
         Dim t_dtv_dataGrid As New DataView(p_dtt)
         Dim t_dtt_dataGrid As DataTable
@@ -964,7 +964,7 @@ Public Class RFI
         Dim t_alt_catalogosInsertados As ArrayList
         Dim t_dtr_filaNueva As DataRow
 
-        t_dtv_dataGrid.RowFilter = "id_subtipoCatalogo=" & t_int
+        t_dtv_dataGrid.RowFilter = "id_subtipoCatalogo=" & p_int_idSubtipoCatalogo
         ' Sorting by id_catalogo makes the "differs from the previous one" test below enough to
         ' list each catalog once.
         t_dtv_dataGrid.Sort = "id_catalogo"
@@ -987,7 +987,7 @@ Public Class RFI
         'aca otro for each que muestra las sumas de los elementos de los anteriores
         For Each t_int_catalogo As Integer In t_alt_catalogosInsertados
             t_int_catalogoAnterior = t_int_catalogo  '' aca se recore el grid y se muestra las sumas de cada subtipo en la fila
-            t_dtv_dataGrid.RowFilter = "id_subtipoCatalogo=" & t_int & " and id_catalogo=" & t_int_catalogo
+            t_dtv_dataGrid.RowFilter = "id_subtipoCatalogo=" & p_int_idSubtipoCatalogo & " and id_catalogo=" & t_int_catalogo
             t_dtt_dataGrid = t_dtv_dataGrid.ToTable.Copy   ' aca se llena las demás columnas-------------------
             t_dtr_filaNueva = t_dtt.NewRow
             t_obj_catalogo = New cat_catalogo(t_int_catalogo, -1)
@@ -1187,12 +1187,12 @@ Public Class RFI
     Private Shared Function f_dtt_establecerEJEY(ByVal p_dtt As DataTable, ByRef p_str_tituloY As String) As DataTable
         If p_dtt IsNot Nothing Then
             p_dtt.Columns.Add("valores", GetType(Double))
-            Dim t_dtt As New DataView(p_dtt)
-            t_dtt.RowFilter = "valor>0"
-            t_dtt.Sort = "valor"
+            Dim t_dtv As New DataView(p_dtt)
+            t_dtv.RowFilter = "valor>0"
+            t_dtv.Sort = "valor"
             Dim t_dbl_minimo As Double = 0
-            If t_dtt.Count > 0 Then
-                If Double.TryParse(t_dtt(0)("valor"), t_dbl_minimo) Then
+            If t_dtv.Count > 0 Then
+                If Double.TryParse(t_dtv(0)("valor"), t_dbl_minimo) Then
                     Dim t_dbl_valor As Double = 1
                     ' The scale starts at 1 and grows by factors of 1000 until it reaches the
                     ' smallest positive valor, then steps back one factor. A minimum of 2,500,000

@@ -185,24 +185,24 @@ Namespace samm_web
             Dim bol_quitarID As Boolean
             bol_quitarID = Me.f_bol_quitarID()
             If m_obj_repReporte.a_bol_esFormato And m_objV_filtros.Count > 1 Then
-                Dim int_id As Integer
+                Dim int_indice As Integer
                 Dim campoReporte As samm_datos.rep_campoReporte
-                For int_id = 0 To m_objV_filtros.Count - 1
-                    campoReporte = m_objV_filtros.Item(int_id)
+                For int_indice = 0 To m_objV_filtros.Count - 1
+                    campoReporte = m_objV_filtros.Item(int_indice)
                     If campoReporte.a_str_campoReporte = "id" And bol_quitarID Then
                         ' Exit For is required: the loop bound was fixed before RemoveAt shifted
                         ' the list, so going on would index past the end.
-                        m_objV_filtros.RemoveAt(int_id)
+                        m_objV_filtros.RemoveAt(int_indice)
                         Exit For
                     End If
                 Next
             End If
         End Sub
         Private Function f_bol_quitarID() As Boolean
-            Dim int_id As Integer
+            Dim int_indice As Integer
             Dim campoReporte As samm_datos.rep_campoReporte
-            For int_id = 0 To m_objV_filtros.Count - 1
-                campoReporte = m_objV_filtros.Item(int_id)
+            For int_indice = 0 To m_objV_filtros.Count - 1
+                campoReporte = m_objV_filtros.Item(int_indice)
                 If campoReporte.a_str_campoReporte = "id" And campoReporte.a_bol_parametroTotal Then
                     Return False
                 End If
